@@ -80,8 +80,8 @@ Public Class clsMaHoa
 
         Try
             des.IV = New Byte(7) {}
-            Dim pdb As PasswordDeriveBytes = New PasswordDeriveBytes(key, New Byte(-1) {})
-            des.Key = pdb.CryptDeriveKey("RC2", "MD5", 128, New Byte(7) {})
+            ' The key CryptDeriveKey("RC2", "MD5", 128) derives: the MD5 hash of the key's UTF-8 bytes.
+            des.Key = MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(key))
             Dim ms As New MemoryStream((value.Length * 2) - 1)
             Dim encStream As CryptoStream = New CryptoStream(ms, des.CreateEncryptor(), CryptoStreamMode.Write)
             Dim plainBytes As [Byte]() = System.Text.Encoding.UTF8.GetBytes(value)
@@ -104,9 +104,8 @@ Public Class clsMaHoa
         Try
 
             des.IV = New Byte(7) {}
-            Dim pdb As PasswordDeriveBytes = New PasswordDeriveBytes(key, New Byte(-1) {})
 
-            des.Key = pdb.CryptDeriveKey("RC2", "MD5", 128, New Byte(7) {})
+            des.Key = MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(key))
 
             Dim encStream As CryptoStream
             Dim plainBytes As [Byte]() = Convert.FromBase64String(value)
@@ -133,9 +132,10 @@ Public Class clsMaHoa
 
 #Region " Encrypt/Decript using Cert "
     Public Shared Function Encrypt_CertString(ByVal StringEncrypt As String, ByVal sCert As String) As String
-        Dim cert As New X509Certificate2
+        Dim cert As X509Certificate2
         Try
-            cert.Import(Convert.FromBase64String(sCert))
+            ' Loaded through the constructor: Import throws where certificates are immutable (Mono).
+            cert = New X509Certificate2(Convert.FromBase64String(sCert))
             Return Encrypt_Cert(StringEncrypt, cert)
         Catch ex As Exception
             Throw ex

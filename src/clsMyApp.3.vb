@@ -331,7 +331,7 @@ Partial Public Class clsMyApp
     ''' </summary>
     Public Function checkEmtySetDefault(ByVal pr As Object, ByVal DefaultValue As String) As String
         checkEmtySetDefault = ""
-        If (IsDBNull(pr) Or pr = "") Then
+        If (IsDBNull(pr) OrElse pr = "") Then
             checkEmtySetDefault = DefaultValue
         Else
             checkEmtySetDefault = CStr(pr)

@@ -85,7 +85,7 @@ Partial Public Class clsMyApp
         Dim mdData As String
         Dim tmp As String
         Select Case varDataType
-            Case MyDataType.dtChar
+            Case MyDataType.StringType
                 If Len(Value) > 0 Then
                     tmp = Trim(Value)
                     ' "&" is replaced first so the entities added below are not escaped twice.
@@ -98,14 +98,14 @@ Partial Public Class clsMyApp
                 End If
 
             ' A numeric value is passed on without trimming.
-            Case MyDataType.dtNumber
+            Case MyDataType.NumericType
                 If IsNumeric(Value) Then
                     mdData = Value
                 Else
                     mdData = ""
                 End If
 
-            Case MyDataType.dtDate
+            Case MyDataType.DateType
                 If IsDate(Value) Then
                     mdData = CType(StringToDate(Value, MsgDateFormat), String)
                 Else
@@ -113,7 +113,7 @@ Partial Public Class clsMyApp
                 End If
 
             ' A non-numeric value becomes "0" rather than "".
-            Case MyDataType.dtBoolean
+            Case MyDataType.NumericType0
                 If IsNumeric(Value) Then
                     mdData = Value
                 Else
@@ -128,7 +128,7 @@ Partial Public Class clsMyApp
 
     End Function
 
-    Public Function MsgBox(ByVal Message As String, ByVal StyleMessage As Long, Optional ByVal DefaultCommand As Long = 0) As Long
+    Public Function MsgBox(ByVal Message As String, Optional ByVal StyleMessage As Long = 0, Optional ByVal DefaultCommand As Long = 0) As Long
         Dim frmMsgBox As New frmMsgBox
         frmMsgBox.Message = Message
         frmMsgBox.StyleMessage = StyleMessage

@@ -381,7 +381,7 @@ Partial Public Class clsMyApp
         Return (Base64_StrToBase64(strOriginal))
     End Function
     Function DeEncodeHQ(ByVal strOriginal As String) As String
-        Return Base64_StrToBase64(strOriginal)
+        Return Base64_Base64ToStr(strOriginal)
     End Function
     Public Function MaHoa(ByVal src As String, ByVal FStr As String) As String
         ' Only the first 10 characters of Key_MADNCurr are compared. On a match, plain Base64 of

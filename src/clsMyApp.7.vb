@@ -230,7 +230,7 @@ Partial Public Class clsMyApp
 
     Public Function Compress(ByVal msg As String) As String
         Try
-            Return ObveDex.Compression.Compress(msg)
+            Return LHCCompress(msg)
         Catch ex As Exception
             Me.ErrHandle(ex, "Compress", "")
             Return ""
@@ -239,7 +239,7 @@ Partial Public Class clsMyApp
 
     Public Function DeCompress(ByVal msg As String) As String
         Try
-            Return ObveDex.Compression.DeCompress(msg)
+            Return LHCDecompress(msg)
         Catch ex As Exception
             Me.ErrHandle(ex, "DeCompress", "")
             Return ""
@@ -575,11 +575,11 @@ Partial Public Class clsMyApp
                     objResult = sqlCommand.ExecuteScalar
                 Case TypeExecuteSQL.ExecuteNonQuery
                     objResult = sqlCommand.ExecuteNonQuery
-                Case TypeExecuteSQL.Table
+                Case TypeExecuteSQL.ExecuteReturnDataset
                     sqlDataAdapter.SelectCommand = sqlCommand
                     sqlDataAdapter.Fill(ds)
                     objResult = ds
-                Case TypeExecuteSQL.DataTable
+                Case TypeExecuteSQL.ExecuteReturnDatatable
                     sqlDataAdapter.SelectCommand = sqlCommand
                     sqlDataAdapter.Fill(dt)
                     objResult = dt
@@ -596,9 +596,9 @@ Partial Public Class clsMyApp
                     objResult = -1
                 Case TypeExecuteSQL.ExecuteNonQuery
                     objResult = -1
-                Case TypeExecuteSQL.Table
+                Case TypeExecuteSQL.ExecuteReturnDataset
                     objResult = Nothing
-                Case TypeExecuteSQL.DataTable
+                Case TypeExecuteSQL.ExecuteReturnDatatable
                     objResult = Nothing
                 Case Else
                     MsgBox("^ ^ chưa thực hiện.", 0, 0)

@@ -257,7 +257,7 @@ Partial Public Class clsMyApp
                             fieldtype = nodeF.SelectSingleNode("Type").InnerText
                             ' Concatenating "" turns a DBNull cell into an empty string, and an
                             ' empty string passes the check.
-                            str = dsTokhai.Tables(0).Rows(i).Item(Fieldname) & ""
+                            str = dshang.Tables(0).Rows(i).Item(Fieldname) & ""
                             If fieldtype = "an" Then
                                 If Not isCheck_Kytu_an(str) Then
                                     errCol(j_count) = Fieldname

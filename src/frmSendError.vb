@@ -11,7 +11,7 @@ Public Class frmSendError
     ''' sendError writes "EcusErr.log" as a literal, so changing this constant only changes what
     ''' sendError1 sends.
     ''' </summary>
-    Const LogFile As String = "EcusErr.log"
+    Friend Const LogFile As String = "EcusErr.log"
     ''' <summary>
     ''' Must be set before the form loads. Load copies it into txtErrTechnical, and sendError sends
     ''' that text box, not this field.
