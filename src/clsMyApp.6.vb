@@ -410,6 +410,8 @@ Partial Public Class clsMyApp
                 ";User ID=" & glbDatabaseUserK3 & _
                 ";Password=" & glbDatabasePasswordK3 & _
                 ";Trusted_Connection=False;"
+            glbDataAdapterK3 = New SqlClient.SqlDataAdapter
+            glbBuilderK3 = New SqlClient.SqlCommandBuilder
 
             glbConnK3.Open()
             ' glbIsConnnected is shared by the K3, X3 and G3 opens, so it reflects only the last
@@ -441,6 +443,7 @@ Partial Public Class clsMyApp
                 ";User ID=" & glbDatabaseUserX3 & _
                 ";Password=" & glbDatabasePasswordX3 & _
                 ";Trusted_Connection=False;"
+            glbDataAdapterX3 = New SqlClient.SqlDataAdapter
 
             glbConnX3.Open()
             glbIsConnnected = True
@@ -467,6 +470,7 @@ Partial Public Class clsMyApp
                 ";User ID=" & glbDatabaseUserG3 & _
                 ";Password=" & glbDatabasePasswordG3 & _
                 ";Trusted_Connection=False;"
+            glbDataAdapterG3 = New SqlClient.SqlDataAdapter
 
             glbConnG3.Open()
             glbIsConnnected = True

@@ -162,7 +162,9 @@ Partial Public Class clsMyApp
             If Not isAccess Then
                 ' dung connection ở class  
                 glbConn = New SqlClient.SqlConnection()
-                glbConn.ConnectionString = "Server=" & glbDatabaseServer & ";Database=" & glbDatabaseName & ";User ID=" & glbDatabaseUser & ";Password=" & glbDatabasePassword & ";Trusted_Connection=False;Connection Reset=FALSE"
+                glbConn.ConnectionString = "Server=" & glbDatabaseServer & ";Database=" & glbDatabaseName & ";User ID=" & glbDatabaseUser & ";Password=" & glbDatabasePassword & ";Trusted_Connection=False"
+                glbDataAdapter = New SqlClient.SqlDataAdapter()
+                glbBuilder = New SqlClient.SqlCommandBuilder()
             Else
                 ' Only the bare default name is expanded, to the DATA folder under the startup
                 ' path. Any other value is used as the full path.
@@ -172,6 +174,9 @@ Partial Public Class clsMyApp
                 ' dung connection ở class  
                 glbConn = New OleDb.OleDbConnection()
                 glbConn.ConnectionString = "Provider = Microsoft.Jet.OleDB.4.0;Data Source =" & glbDatabaseFile & ";Jet OLEDB:Database Password=YOUR_DATABASE_PASSWORD"
+                glbDataAdapter = New OleDb.OleDbDataAdapter()
+                glbBuilder = New OleDb.OleDbCommandBuilder()
+                glbCommand = glbConn.CreateCommand()
             End If
             glbConn.Open()
             ' Set only after Open succeeds. Any failure clears it in the Catch.
@@ -216,6 +221,9 @@ Partial Public Class clsMyApp
             ' dung connection ở class  
             glbConnK3 = New OleDb.OleDbConnection()
             glbConnK3.ConnectionString = "Provider = Microsoft.Jet.OleDB.4.0;Data Source =" & glbDatabaseFileK3 & ";Jet OLEDB:Database Password=" & glbDatabasePasswordAccessK3
+            glbDataAdapterK3 = New OleDb.OleDbDataAdapter()
+            glbBuilderK3 = New OleDb.OleDbCommandBuilder()
+            glbCommandK3 = glbConnK3.CreateCommand()
 
             glbConnK3.Open()
             glbIsConnnectedK3 = True
