@@ -15,15 +15,22 @@ fi
 
 dotnet build tests/EVTAROUtil.Tests/EVTAROUtil.Tests.vbproj -nologo -v q -clp:ErrorsOnly
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q -clp:ErrorsOnly
+dotnet build stubs/ErrorService/ErrorService.vbproj -nologo -v q -clp:ErrorsOnly
 
 # The SQL Server stand-in on a free loopback port, with a fresh data folder and the library's schema.
 data=$(mktemp -d)
-export EVT_SQL_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
+free_port() { python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])'; }
+export EVT_SQL_PORT=$(free_port)
 export EVT_SQL_USER=sa EVT_SQL_PASSWORD='Stand-in#1'
 dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$EVT_SQL_PORT" "$data/sql" "$EVT_SQL_USER" "$EVT_SQL_PASSWORD" src/Schema.sql > "$data/sql.log" 2>&1 &
 sql_pid=$!
-trap 'kill $sql_pid 2>/dev/null; rm -rf "$data"' EXIT
-for _ in $(seq 50); do grep -q listening "$data/sql.log" && break; sleep 0.2; done
+# The error service stand-in: the proxy setting points the report's address at it.
+err_port=$(free_port)
+export EVT_ERR_DIR="$data/reports" http_proxy="http://127.0.0.1:$err_port"
+dotnet stubs/ErrorService/bin/Debug/net10.0/ErrorService.dll "$err_port" "$EVT_ERR_DIR" > "$data/err.log" 2>&1 &
+err_pid=$!
+trap 'kill $sql_pid $err_pid 2>/dev/null; rm -rf "$data"' EXIT
+for _ in $(seq 50); do grep -q listening "$data/sql.log" && grep -q listening "$data/err.log" && break; sleep 0.2; done
 
 out=tests/EVTAROUtil.Tests/bin/Debug/net48
 export MONO_IOMAP=all
