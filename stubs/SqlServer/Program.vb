@@ -110,7 +110,6 @@ Public Class Session
     ''' <summary>Sends the reply as packets of type 4 (tabular result).</summary>
     Private Sub Send(ByVal w As TdsWriter)
         Dim payload As Byte() = w.ToArray()
-        If Environment.GetEnvironmentVariable("TDS_DUMP") = "1" Then Console.Error.WriteLine(BitConverter.ToString(payload))
         Dim offset As Integer = 0
         Do
             Dim size As Integer = Math.Min(PacketSize - 8, payload.Length - offset)
