@@ -8,8 +8,8 @@ Imports System.Xml
 Public Class frmSendError
     Const cmsSOAPListener As String = "http://errorreport.example/ServiceError/ServiceError.asp"
     ''' <summary>
-    ''' sendError writes "EcusErr.log" as a literal, so changing this constant only changes what
-    ''' sendError1 sends.
+    ''' ErrorLog writes the log under this name. sendError writes "EcusErr.log" as a literal, so
+    ''' changing this constant only changes where ErrorLog writes and what sendError1 sends.
     ''' </summary>
     Friend Const LogFile As String = "EcusErr.log"
     ''' <summary>

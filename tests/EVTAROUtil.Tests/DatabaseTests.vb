@@ -5,28 +5,20 @@ Public Class DatabaseTests
     Public Sub WrongPasswordGivesFalseAndTheErrorDialog()
         Dim app As clsMyApp = NewDbApp()
         app.glbDatabasePassword = "sai"
-        Dim shown As String = ""
-        Dialogs.Expect(Of frmErrHandle)(Sub(f)
-                                            shown = Dialogs.Find(f, "lblMsg").Text
-                                            Dialogs.Press(f, "cmdDong")
-                                        End Sub)
+        Dim shown = Dialogs.ReadThenClick(Of frmErrHandle)("cmdDong")
         Assert.False(app.SQLOpenConn())
         Dialogs.Done()
-        Assert.Contains("Login failed for user 'sa'", shown)
+        Assert.Contains("Login failed for user 'sa'", shown.Value)
         Assert.False(app.glbIsConnnected)
     End Sub
 
     <Fact>
     Public Sub OptimiseRunsTheReindexProcedureAndAccessModeIsRefused()
         Dim app As clsMyApp = NewDbApp()
-        Dim said As String = ""
-        Dialogs.Expect(Of frmMsgBox)(Sub(f)
-                                         said = Dialogs.Find(f, "lblMsg").Text
-                                         Dialogs.Press(f, "cmdOK")
-                                     End Sub)
+        Dim said = Dialogs.ReadThenClick(Of frmMsgBox)("cmdOK")
         app.ToiUuCSDL()
         Dialogs.Done()
-        Assert.Equal("Đã thực hiện xong", said)
+        Assert.Equal("Đã thực hiện xong", said.Value)
         Assert.False(app.checkRunAccess())
         app.isAccess = True
         Dialogs.Click(Of frmMsgBox)("cmdOK")
@@ -64,14 +56,10 @@ Public Class DatabaseTests
     <Fact>
     Public Sub FailingQueryShowsTheErrorAndGivesNothing()
         Dim app As clsMyApp = NewDbApp()
-        Dim shown As String = ""
-        Dialogs.Expect(Of frmErrHandle)(Sub(f)
-                                            shown = Dialogs.Find(f, "lblMsg").Text
-                                            Dialogs.Press(f, "cmdDong")
-                                        End Sub)
+        Dim shown = Dialogs.ReadThenClick(Of frmErrHandle)("cmdDong")
         Assert.Null(app.SQLOpenDataSet("Select * From KhongCo", "X"))
         Dialogs.Done()
-        Assert.Contains("KhongCo", shown)
+        Assert.Contains("KhongCo", shown.Value)
         Dialogs.Click(Of frmErrHandle)("cmdDong")
         Assert.Null(app.SQLExecuteScalar("Select Khong From SDVT"))
         Dialogs.Done()

@@ -76,24 +76,20 @@ Public Class DialogTests
     <Fact>
     Public Sub CloudAccountNeedsBothFieldsBeforeItIsValid()
         Dim app As New clsMyApp
-        Dim warning As String = ""
         Dialogs.Expect(Of frmTaiKhoanEVTAROCloud)(Sub(f)
                                                       Assert.Equal("EVTARO", Dialogs.Find(f, "txtAccName").Text)
                                                       Dialogs.Find(f, "txtAccName").Text = "congty"
                                                       Dialogs.Find(f, "txtAccPass").Text = ""
                                                       Dialogs.Press(f, "cmdOK")
                                                   End Sub)
-        Dialogs.Expect(Of frmMsgBox)(Sub(f)
-                                         warning = Dialogs.Find(f, "lblMsg").Text
-                                         Dialogs.Press(f, "cmdOK")
-                                     End Sub)
+        Dim warning = Dialogs.ReadThenClick(Of frmMsgBox)("cmdOK")
         Dialogs.Expect(Of frmTaiKhoanEVTAROCloud)(Sub(f)
                                                       Dialogs.Find(f, "txtAccPass").Text = "mk1"
                                                       Dialogs.Press(f, "cmdOK")
                                                   End Sub)
         Assert.True(app.CauHinhTaiKhoanEVTAROCloud())
         Dialogs.Done()
-        Assert.Equal("Bạn phải nhập mật khẩu", warning)
+        Assert.Equal("Bạn phải nhập mật khẩu", warning.Value)
         Assert.True(app.ValidCloud)
         Assert.Equal("congty", app.AccName)
         Assert.Equal("mk1", app.AccPass)

@@ -19,6 +19,16 @@ Public Class Dialogs
         Expect(Of T)(Sub(f) Press(f, buttonName))
     End Sub
 
+    '''<summary>Reads the message label of the next dialog of type T, then clicks the named button.</summary>
+    Public Shared Function ReadThenClick(Of T As Form)(ByVal buttonName As String) As Runtime.CompilerServices.StrongBox(Of String)
+        Dim shown As New Runtime.CompilerServices.StrongBox(Of String)("")
+        Expect(Of T)(Sub(f)
+                         shown.Value = Find(f, "lblMsg").Text
+                         Press(f, buttonName)
+                     End Sub)
+        Return shown
+    End Function
+
     Public Shared Sub Press(ByVal f As Form, ByVal buttonName As String)
         CType(Find(f, buttonName), Button).PerformClick()
     End Sub

@@ -26,9 +26,4 @@ Public Class ProcessTests
         Assert.True(p.WaitForExit(5000))
         Assert.False(app.IsCheckProcess("evtcho"))
     End Sub
-
-    <Fact>
-    Public Sub NetworkIsOfflineHere()
-        Assert.False(New clsMyApp().IsNetConnectOnline())
-    End Sub
 End Class

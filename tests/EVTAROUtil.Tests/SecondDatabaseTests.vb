@@ -37,14 +37,10 @@ Public Class SecondDatabaseTests
         Assert.Equal(1, CInt(app.SQLExecuteScalarK3("Select Count(*) From SNUOC")))
 
         ' Outside a transaction the error is shown, with the table name when asked for.
-        Dim shown As String = ""
-        Dialogs.Expect(Of frmErrHandle)(Sub(f)
-                                            shown = Dialogs.Find(f, "lblMsg").Text
-                                            Dialogs.Press(f, "cmdDong")
-                                        End Sub)
+        Dim shown = Dialogs.ReadThenClick(Of frmErrHandle)("cmdDong")
         Assert.Equal(-1, app.SQLUpdateDatasetK3("Select * From SNUOC Where 0=1", "SNUOC", ds, False, True))
         Dialogs.Done()
-        Assert.StartsWith("Bảng dữ liệu: SNUOC", shown)
+        Assert.StartsWith("Bảng dữ liệu: SNUOC", shown.Value)
     End Sub
 
     <Fact>
