@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds the library and its tests, then runs the tests under Mono inside Xvfb.
+# Builds the library, its tests, the stand-ins and the example, then runs the tests under Mono inside Xvfb.
 # Installs the Debian packages it needs when they are missing.
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -16,6 +16,7 @@ fi
 dotnet build tests/EVTAROUtil.Tests/EVTAROUtil.Tests.vbproj -nologo -v q -clp:ErrorsOnly
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q -clp:ErrorsOnly
 dotnet build stubs/ErrorService/ErrorService.vbproj -nologo -v q -clp:ErrorsOnly
+dotnet build examples/Example/Example.vbproj -nologo -v q -clp:ErrorsOnly
 
 # The SQL Server stand-in on a free loopback port, with a fresh data folder and the library's schema.
 data=$(mktemp -d)

@@ -1,4 +1,13 @@
 Public Class ProcessTests
+    ''' <summary>Polls for up to 5 s: a started process takes a moment to appear or to run.</summary>
+    Private Shared Function WaitUntil(ByVal condition As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 50
+            If condition() Then Return True
+            Threading.Thread.Sleep(100)
+        Next
+        Return condition()
+    End Function
+
     <Fact>
     Public Sub CallProcessStartsTheProgram()
         Dim app As New clsMyApp
@@ -7,11 +16,7 @@ Public Class ProcessTests
         File.WriteAllText(script, "#!/bin/sh" & vbLf & "touch ""$0.ran""" & vbLf)
         Process.Start(New ProcessStartInfo("chmod", "+x " & script) With {.UseShellExecute = False}).WaitForExit()
         app.CallProcess(script)
-        Dim waited As Integer = 0
-        While Not File.Exists(script & ".ran") AndAlso waited < 50
-            Threading.Thread.Sleep(100) : waited += 1
-        End While
-        Assert.True(File.Exists(script & ".ran"))
+        Assert.True(WaitUntil(Function() File.Exists(script & ".ran")))
     End Sub
 
     <Fact>
@@ -21,7 +26,7 @@ Public Class ProcessTests
         File.Copy("/bin/sleep", exe, True)
         Assert.False(app.IsCheckProcess("evtcho"))
         Dim p As Process = Process.Start(New ProcessStartInfo(exe, "30") With {.UseShellExecute = False})
-        Assert.True(app.IsCheckProcess("evtcho"))
+        Assert.True(WaitUntil(Function() app.IsCheckProcess("evtcho")))
         app.KillProcess("evtcho")
         Assert.True(p.WaitForExit(5000))
         Assert.False(app.IsCheckProcess("evtcho"))
