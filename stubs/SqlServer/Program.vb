@@ -279,7 +279,7 @@ Public Class TdsReader
         p.Type = CByte([Byte]())
         Dim start As Integer = Position
         Select Case p.Type
-            Case &H26, &H68, &H6D, &H6F, &H6E
+            Case &H26, &H68, &H6D, &H6F
                 Dim len As Integer = [Byte]()
                 p.TypeInfo = New Byte() {CByte(len)}
                 Dim n As Integer = [Byte]()
@@ -289,7 +289,6 @@ Public Class TdsReader
                     Case &H26 : p.Value = If(n = 1, CLng(b(0)), If(n = 2, CLng(BitConverter.ToInt16(b, 0)), If(n = 4, CLng(BitConverter.ToInt32(b, 0)), BitConverter.ToInt64(b, 0))))
                     Case &H68 : p.Value = CLng(If(b(0) <> 0, 1, 0))
                     Case &H6D : p.Value = If(n = 4, CDbl(BitConverter.ToSingle(b, 0)), BitConverter.ToDouble(b, 0))
-                    Case &H6E : p.Value = If(n = 4, BitConverter.ToInt32(b, 0) / 10000.0, ((CLng(BitConverter.ToInt32(b, 0)) << 32) Or BitConverter.ToUInt32(b, 4)) / 10000.0)
                     Case &H6F
                         Dim d As Date = If(n = 4, New Date(1900, 1, 1).AddDays(BitConverter.ToUInt16(b, 0)).AddMinutes(BitConverter.ToUInt16(b, 2)),
                                            New Date(1900, 1, 1).AddDays(BitConverter.ToInt32(b, 0)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(b, 4) / 0.3)))
@@ -304,25 +303,20 @@ Public Class TdsReader
                 Dim v As Decimal = CDec(mag) / CDec(Math.Pow(10, p.TypeInfo(2)))
                 If sign = 0 Then v = -v
                 If v = Decimal.Truncate(v) Then p.Value = CLng(v) Else p.Value = CDbl(v)
-            Case &HE7, &HA7, &HEF, &HAF
+            Case &HE7
                 p.TypeInfo = Take(7)
-                Dim enc As Encoding = If(p.Type = &HE7 OrElse p.Type = &HEF, Encoding.Unicode, Encoding.Latin1)
                 If BitConverter.ToUInt16(p.TypeInfo, 0) = &HFFFF Then
-                    p.Value = ReadPlp(enc)
+                    p.Value = ReadPlp()
                 Else
                     Dim n As Integer = [UShort]()
-                    p.Value = If(n = &HFFFF, CObj(DBNull.Value), enc.GetString(Take(n)))
+                    p.Value = If(n = &HFFFF, CObj(DBNull.Value), Encoding.Unicode.GetString(Take(n)))
                 End If
-            Case &H63, &H23
-                p.TypeInfo = Take(9)
-                Dim n As Integer = BitConverter.ToInt32(Take(4), 0)
-                p.Value = If(n = -1, CObj(DBNull.Value), If(p.Type = &H63, Encoding.Unicode, Encoding.Latin1).GetString(Take(n)))
             Case Else
                 Throw New NotSupportedException("parameter type 0x" & p.Type.ToString("X2"))
         End Select
     End Sub
 
-    Private Function ReadPlp(ByVal enc As Encoding) As Object
+    Private Function ReadPlp() As Object
         Dim total As ULong = BitConverter.ToUInt64(Take(8), 0)
         If total = ULong.MaxValue Then Return DBNull.Value
         Dim all As New MemoryStream
@@ -331,7 +325,7 @@ Public Class TdsReader
             If n = 0 Then Exit Do
             all.Write(Take(n), 0, n)
         Loop
-        Return enc.GetString(all.ToArray())
+        Return Encoding.Unicode.GetString(all.ToArray())
     End Function
 End Class
 
@@ -400,28 +394,18 @@ Public Class TdsWriter
         [Byte](p.Type) : Bytes(p.TypeInfo)
         Dim v As Object = p.Value
         Select Case p.Type
-            Case &HE7, &HEF, &HA7, &HAF
-                Dim enc As Encoding = If(p.Type = &HE7 OrElse p.Type = &HEF, Encoding.Unicode, Encoding.Latin1)
+            Case &HE7
                 Dim max As Boolean = BitConverter.ToUInt16(p.TypeInfo, 0) = &HFFFF
                 If v Is Nothing OrElse v Is DBNull.Value Then
                     If max Then Bytes(BitConverter.GetBytes(ULong.MaxValue)) Else [UShort](&HFFFF)
                 Else
-                    Dim b As Byte() = enc.GetBytes(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))
+                    Dim b As Byte() = Encoding.Unicode.GetBytes(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))
                     If max Then
                         Bytes(BitConverter.GetBytes(CULng(b.Length))) : Int(b.Length) : Bytes(b) : Int(0)
                     Else
                         [UShort](b.Length) : Bytes(b)
                     End If
                 End If
-            Case &H6A, &H6C
-                Dim len As Integer = p.TypeInfo(0)
-                If v Is Nothing OrElse v Is DBNull.Value Then [Byte](0) : Return
-                Dim d As Decimal = Convert.ToDecimal(v) * CDec(Math.Pow(10, p.TypeInfo(2)))
-                Dim mag As Byte() = New Numerics.BigInteger(Decimal.Truncate(Math.Abs(d))).ToByteArray()
-                [Byte](len) : [Byte](If(d < 0, 0, 1))
-                For i As Integer = 0 To len - 2
-                    [Byte](If(i < mag.Length, mag(i), CByte(0)))
-                Next
             Case Else
                 Value(New ColumnInfo With {.Kind = KindOf(p.Type, p.TypeInfo(0))}, v)
         End Select
@@ -430,7 +414,7 @@ Public Class TdsWriter
     Private Shared Function KindOf(ByVal type As Byte, ByVal len As Integer) As ColumnKind
         Select Case type
             Case &H68 : Return ColumnKind.Bit
-            Case &H6D, &H6E : Return ColumnKind.Float
+            Case &H6D : Return ColumnKind.Float
             Case &H6F : Return ColumnKind.DateTime
             Case Else : Return If(len = 8, ColumnKind.BigInt, ColumnKind.Int)
         End Select
