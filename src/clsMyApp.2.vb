@@ -231,7 +231,7 @@ Partial Public Class clsMyApp
                 If j >= 0 Then
                     ' Maps an accented letter to the plain letter at the same index in this
                     ' string. Characters not in the accented list pass through unchanged.
-                    StrB.Append("aaaaaaaaaaaaaaaaaeeeeeeeeeeeiiiiiooooooooooooooooouuuuuuuuuuuyyyyydAAAAAAAAAAAAAAAAAEEEEEEEEEEEIIIIIOOOOOOOOOOOOOOOOOUUUUUUUUUUYYYYYDD".Chars(j))
+                    StrB.Append("aaaaaaaaaaaaaaaaaeeeeeeeeeeeiiiiiooooooooooooooooouuuuuuuuuuuyyyyydAAAAAAAAAAAAAAAAAEEEEEEEEEEEIIIIIOOOOOOOOOOOOOOOOOUUUUUUUUUUUYYYYYDD".Chars(j))
                 Else
                     StrB.Append(Data.Chars(i))
                 End If

@@ -117,7 +117,6 @@ Partial Class frmMsgBox1
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(306, 141)
-        Me.ControlBox = False
         Me.Controls.Add(Me.Panel1)
         Me.Controls.Add(Me.Pic_info)
         Me.Controls.Add(Me.Pic_Question)
@@ -129,6 +128,7 @@ Partial Class frmMsgBox1
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = " Thông báo"
+        Me.ControlBox = False
         Me.TopMost = True
         CType(Me.Pic_Question, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Pic_info, System.ComponentModel.ISupportInitialize).EndInit()

@@ -33,6 +33,14 @@ Public Class Dialogs
         CType(Find(f, buttonName), Button).PerformClick()
     End Sub
 
+    ''' <summary>Fails when a shown button of the form does not lie wholly inside its client area.</summary>
+    Public Shared Sub AssertButtonsShowInFull(ByVal f As Form)
+        For Each name As String In New String() {"cmdOK", "cmdYes", "cmdNo", "cmdCancel"}
+            Dim b As Control = Find(f, name)
+            If b.Visible Then Assert.True(f.ClientRectangle.Contains(f.RectangleToClient(b.RectangleToScreen(b.ClientRectangle))), name & " is cut off")
+        Next
+    End Sub
+
     Public Shared Function Find(ByVal f As Form, ByVal name As String) As Control
         Return f.Controls.Find(name, True)(0)
     End Function

@@ -51,6 +51,7 @@ Public Class TextTests
         Assert.NotEqual("Cục Hải quan Đà Nẵng", tcvn)
         Assert.Equal("Cục Hải quan Đà Nẵng", app.FontTCVN2Unicode(tcvn))
         Assert.Equal("Cuc Hai quan Da Nang", app.FontUnicode2Unsigned("Cục Hải quan Đà Nẵng"))
+        Assert.Equal("CONG TY XAY DUNG SO 1 YD", app.FontUnicode2Unsigned("CÔNG TY XÂY DỰNG SỐ 1 ỴÐ"))
         Assert.Equal("", app.FontTCVN2Unicode(Nothing))
 
         Dim dt As New DataTable
