@@ -22,6 +22,11 @@ Module Program
         End If
         folder = args(1)
         Directory.CreateDirectory(folder)
+        ' Numbers on from the reports the folder already holds, so a restart overwrites none.
+        For Each f As String In Directory.GetFiles(folder, "report-*.xml")
+            Dim n As Integer
+            If Integer.TryParse(Path.GetFileNameWithoutExtension(f).Substring(7), n) Then count = Math.Max(count, n)
+        Next
         Dim listener As New TcpListener(IPAddress.Loopback, Integer.Parse(args(0)))
         listener.Start()
         Console.WriteLine("error service stand-in listening on 127.0.0.1:" & args(0))

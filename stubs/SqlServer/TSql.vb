@@ -38,6 +38,8 @@ Public Class Engine
     Private Shared ReadOnly CreateLock As New Object
     Private ReadOnly db As SqliteConnection
     Private fmtOnly, browse, noCount As Boolean
+    ' @@IDENTITY: the last value given to an identity column on this session, NULL until the first.
+    Private lastIdentity As Object = DBNull.Value
 
     Public Sub New(ByVal database As String)
         Dim file As String = Path.Combine(Program.DataFolder, database & ".db")
@@ -181,10 +183,11 @@ Public Class Engine
         End If
         Using cmd As SqliteCommand = db.CreateCommand()
             cmd.CommandText = Translate(st)
-            Bind(cmd, st, vars)
+            Bind(cmd, Tokenize(cmd.CommandText), vars)
             Using r As SqliteDataReader = cmd.ExecuteReader()
                 If r.FieldCount = 0 Then
                     Dim count As Integer = Math.Max(r.RecordsAffected, 0)
+                    If first = "INSERT" AndAlso count > 0 Then NoteIdentity(words(If(words(1).Is("INTO"), 2, 1)).Text.Trim("["c, "]"c))
                     w.Done(doneToken, more Or If(isDml AndAlso Not noCount, &H10, 0), If(isDml, count, 0))
                     Return
                 End If
@@ -222,8 +225,20 @@ Public Class Engine
         End Using
     End Function
 
-    Private Shared Sub Bind(ByVal cmd As SqliteCommand, ByVal st As IEnumerable(Of Token), ByVal vars As Dictionary(Of String, Object))
+    ''' <summary>After an insert into table: the new value of its identity column becomes @@IDENTITY;
+    ''' a table without one leaves @@IDENTITY as it was.</summary>
+    Private Sub NoteIdentity(ByVal table As String)
+        Using cmd As SqliteCommand = db.CreateCommand()
+            cmd.CommandText = "SELECT last_insert_rowid() FROM sqlite_master WHERE type = 'table' AND name = @t COLLATE NOCASE AND sql LIKE '%AUTOINCREMENT%'"
+            cmd.Parameters.AddWithValue("@t", table)
+            Dim id As Object = cmd.ExecuteScalar()
+            If id IsNot Nothing Then lastIdentity = id
+        End Using
+    End Sub
+
+    Private Sub Bind(ByVal cmd As SqliteCommand, ByVal st As IEnumerable(Of Token), ByVal vars As Dictionary(Of String, Object))
         For Each name As String In st.Where(Function(t) t.Kind = TokenKind.Var AndAlso Not t.Text.StartsWith("@@")).Select(Function(t) t.Text).Distinct(StringComparer.OrdinalIgnoreCase)
+            If name = "@__identity" Then cmd.Parameters.AddWithValue(name, lastIdentity) : Continue For
             If Not vars.ContainsKey(name) Then Throw New InvalidOperationException("Must declare the scalar variable """ & name & """.")
             cmd.Parameters.AddWithValue(name, If(vars(name), DBNull.Value))
         Next
@@ -483,7 +498,7 @@ Public Class Engine
             ElseIf x.Is("ISNULL") Then
                 out.Append("IFNULL")
             ElseIf x.Kind = TokenKind.Var AndAlso x.Text.Equals("@@IDENTITY", StringComparison.OrdinalIgnoreCase) Then
-                out.Append("last_insert_rowid()")
+                out.Append("@__identity")
             ElseIf x.Text = "+" AndAlso ((prev IsNot Nothing AndAlso prev.Kind = TokenKind.Str) OrElse (nxt IsNot Nothing AndAlso nxt.Kind = TokenKind.Str)) Then
                 out.Append("||")
             ElseIf x.Is("DELETE") AndAlso nxt IsNot Nothing AndAlso Not nxt.Is("FROM") Then

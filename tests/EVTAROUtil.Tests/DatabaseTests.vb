@@ -33,6 +33,10 @@ Public Class DatabaseTests
         app.SQLExecuteSQL("Insert into SDVT(Ma_DVT, Ten_DVT) Values(N'KG', N'Ki-lô-gam')")
         app.SQLExecuteSQL("Insert into SDVT(Ma_DVT, Ten_DVT) Values(N'M', N'Mét')")
         Assert.True(app.CheckTable("SDVT"))
+        ' No identity value on this session yet: @@IDENTITY is NULL, which the library turns into 0.
+        Dialogs.Click(Of frmErrHandle)("cmdDong")
+        Assert.Equal(0L, app.SQLGetLastID("SDVT"))
+        Dialogs.Done()
         Assert.Equal(2, app.SQLOpenDataSet("Select * From SDVT", "SDVT").Tables("SDVT").Rows.Count)
         Assert.Equal(2, app.SQLOpenDataSet_Timeout("Select * From SDVT", "SDVT").Tables("SDVT").Rows.Count)
         Dim two As DataSet = app.SQLOpenDataSet2Table("Select * From SDVT Where Ma_DVT='KG'", "A", "Select * From SDVT", "B")
@@ -48,6 +52,7 @@ Public Class DatabaseTests
 
         app.SQLExecuteSQL("Insert into SYSACTIONLOG(ActionCode) Values(N'A')")
         app.SQLExecuteSQL("Insert into SYSACTIONLOG(ActionCode) Values(N'B')")
+        app.SQLExecuteSQL("Insert into SDVT(Ma_DVT, Ten_DVT) Values(N'T', N'Tấn')")
         Assert.Equal(2L, app.SQLGetLastID("SYSACTIONLOG"))
         Assert.Equal(2L, app.SQLGetLastID("SYSACTIONLOG", "ID"))
         Assert.Equal(0L, app.SQLGetLastID("SYSAPPMENU", "MenuID"))
