@@ -82,7 +82,7 @@ Public Class clsMaHoa
             des.IV = New Byte(7) {}
             ' The key CryptDeriveKey("RC2", "MD5", 128) derives: the MD5 hash of the key's UTF-8 bytes.
             des.Key = MD5.Create().ComputeHash(System.Text.Encoding.UTF8.GetBytes(key))
-            Dim ms As New MemoryStream((value.Length * 2) - 1)
+            Dim ms As New MemoryStream(value.Length * 2)
             Dim encStream As CryptoStream = New CryptoStream(ms, des.CreateEncryptor(), CryptoStreamMode.Write)
             Dim plainBytes As [Byte]() = System.Text.Encoding.UTF8.GetBytes(value)
             encStream.Write(plainBytes, 0, plainBytes.Length)

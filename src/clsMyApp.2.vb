@@ -241,6 +241,7 @@ Partial Public Class clsMyApp
             FontUnicode2Unsigned = StrB.ToString()
         Catch ex As Exception
             Try
+                ErrHandle(ex, "FontUnicode2Unsigned", "")
             Catch ex1 As Exception
             End Try
             Return Nothing

@@ -164,7 +164,7 @@ Partial Public Class clsMyApp
             gsIsProxyDomain_VNACCS = readFormFileConfig(oXmlDoc, CONFIG_NODE_DialUp + "ProxyDomain")
             If gsIsProxyDomain_VNACCS Is Nothing Then
                 gsIsProxyDomain_VNACCS = ""
-                writeToFileConfig(oXmlDoc, CONFIG_NODE_UserInfo + "ProxyDomain", "")
+                writeToFileConfig(oXmlDoc, CONFIG_NODE_DialUp + "ProxyDomain", "")
             End If
             gsIsProxyDomain = gsIsProxyDomain_VNACCS
             glbShowHuongDanToolTip = readFormFileConfig(oXmlDoc, CONFIG_NODE_ECUSVAR + "ShowHuongDanToolTip")
@@ -248,6 +248,7 @@ Partial Public Class clsMyApp
                 ' A missing key or value leaves Byte1 as Nothing, and a non-binary value fails the
                 ' cast; either way the Catch returns "".
                 Byte1 = CType(RegKey.GetValue(ValueName), Byte())  'Ép kiểu Byte()
+                RegKey.Close()
             End If
             For I As Int64 = 0 To Byte1.Length - 1
                 StrChi += String.Format("{0:X2} ", Byte1(I)) '{0:X2} chuyen so Hex
@@ -303,7 +304,7 @@ Partial Public Class clsMyApp
             Return False
         End Try
 
-        Return False
+        Return True
     End Function
     Public Function checkNullString(ByVal pr As Object) As String
         checkNullString = ""

@@ -134,10 +134,11 @@ Partial Public Class clsMyApp
         frmMsgBox.StyleMessage = StyleMessage
         frmMsgBox.DefaultCommand = DefaultCommand
 
-        ' The title font is set before the dialog is shown. ResultMessage is read after the dialog
-        ' closes.
+        ' The title font is set before the dialog is shown. ResultMessage is a field, so it is
+        ' still read after the dialog closes and is disposed.
         SetTitleFont(frmMsgBox)
         frmMsgBox.ShowDialog()
+        frmMsgBox.Dispose()
 
         Return frmMsgBox.ResultMessage
     End Function
@@ -149,6 +150,7 @@ Partial Public Class clsMyApp
 
         SetTitleFont(frmMsgBox1)
         frmMsgBox1.ShowDialog()
+        frmMsgBox1.Dispose()
 
         Return frmMsgBox1.ResultMessage
     End Function
@@ -164,7 +166,7 @@ Partial Public Class clsMyApp
         _info = _info.ToUpper
         If (_info.IndexOf("TAHOMA") > 0) Then
             glbIsFontUnicode_FormTitle = True
-        ElseIf (_info.IndexOf("TIME NEW ROMAN") > 0) Then
+        ElseIf (_info.IndexOf("TIMES NEW ROMAN") > 0) Then
             glbIsFontUnicode_FormTitle = True
         ElseIf (_info.IndexOf("ARIAL") > 0) Then
             glbIsFontUnicode_FormTitle = True
@@ -189,7 +191,7 @@ Partial Public Class clsMyApp
         strInfoToolTip = strInfoToolTip.ToUpper
         If (strInfoToolTip.IndexOf("TAHOMA") > 0) Then
             glbIsFontUnicode_ToolTip = True
-        ElseIf (strInfoToolTip.IndexOf("TIME NEW ROMAN") > 0) Then
+        ElseIf (strInfoToolTip.IndexOf("TIMES NEW ROMAN") > 0) Then
             glbIsFontUnicode_ToolTip = True
         ElseIf (strInfoToolTip.IndexOf("ARIAL") > 0) Then
             glbIsFontUnicode_ToolTip = True

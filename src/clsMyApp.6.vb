@@ -402,6 +402,7 @@ Partial Public Class clsMyApp
     End Function
     Public Function SQLOpenConnK3() As Boolean
         Try
+            If Not glbConnK3 Is Nothing Then glbConnK3.Close()
             glbConnK3 = Nothing
             glbConnK3 = New SqlClient.SqlConnection
             glbConnK3.ConnectionString = _
@@ -435,6 +436,7 @@ Partial Public Class clsMyApp
     End Function
     Public Function SQLOpenConnX3() As Boolean
         Try
+            If Not glbConnX3 Is Nothing Then glbConnX3.Close()
             glbConnX3 = Nothing
             glbConnX3 = New SqlClient.SqlConnection
             glbConnX3.ConnectionString = _
@@ -462,6 +464,7 @@ Partial Public Class clsMyApp
     End Function
     Public Function SQLOpenConnG3() As Boolean
         Try
+            If Not glbConnG3 Is Nothing Then glbConnG3.Close()
             glbConnG3 = Nothing
             glbConnG3 = New SqlClient.SqlConnection
             glbConnG3.ConnectionString = _
@@ -512,6 +515,7 @@ Partial Public Class clsMyApp
             If Not objKey Is Nothing Then
                 ' A missing value leaves Nothing rather than "". A missing key leaves "".
                 myValue = objKey.GetValue(ValueName)
+                objKey.Close()
             End If
             Return myValue
         Catch ex As Exception
@@ -546,6 +550,7 @@ Partial Public Class clsMyApp
             Dim objKey As RegistryKey = objReg.OpenSubKey(Key)
             If Not objKey Is Nothing Then
                 myValue = objKey.GetValue(ValueName)
+                objKey.Close()
             End If
             Return myValue
         Catch ex As Exception

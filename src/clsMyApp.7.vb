@@ -221,7 +221,13 @@ Partial Public Class clsMyApp
             ' ms was just written, so it must be rewound before GZipStream reads from it.
             ms.Position = 0
             Using zip As GZipStream = New GZipStream(ms, CompressionMode.Decompress)
-                zip.Read(buffer, 0, buffer.Length)
+                ' One Read may return fewer bytes than asked for, so it is repeated until the
+                ' buffer is full or the stream ends.
+                Dim got As Integer = 0, n As Integer
+                Do
+                    n = zip.Read(buffer, got, buffer.Length - got)
+                    got += n
+                Loop While n > 0 AndAlso got < buffer.Length
             End Using
             Return Encoding.UTF8.GetString(buffer)
         End Using
@@ -494,7 +500,7 @@ Partial Public Class clsMyApp
     ''' "B" matches ",A,B,C," through LIKE '%,B,%', but it does not match ",BB,".
     ''' </summary>
     Public Function GetNewCodeVNACCS5(ByVal objOldValue As Object, ByVal strTableName As String, ByVal strOldFieldName As String, ByVal strNewFieldName As String, Optional ByVal strSplit As String = ",") As Object
-        Dim objValue As Object = New Object
+        Dim objValue As Object = Nothing
         Dim strSQL As String = String.Empty
         Dim dt As DataTable
         Try
@@ -519,7 +525,8 @@ Partial Public Class clsMyApp
         Catch ex As Exception
             Me.ErrHandle(ex, "GetNewCodeVNACCS5", "")
         End Try
-        ' When no row matches, or MA is empty, the original value is returned unchanged.
+        ' When the lookup fails, no row matches, or MA is empty, the original value is returned
+        ' unchanged.
         If objValue Is Nothing Then
             objValue = objOldValue
         ElseIf String.IsNullOrEmpty(CType(objValue, String)) Then

@@ -172,6 +172,7 @@ Partial Public Class clsMyApp
             If Not keySub Is Nothing Then
                 ' Read the registry value.
                 valueReturn = keySub.GetValue(ValueName)
+                keySub.Close()
             End If
 
             ' Return the registry value.
@@ -221,6 +222,7 @@ Partial Public Class clsMyApp
 
             ' Save the value.
             keySub.SetValue(ValueName, Value)
+            keySub.Close()
 
             ' Signal success.
             RegWriteRegistryWin = True
@@ -519,7 +521,7 @@ Partial Public Class clsMyApp
                 t.Rollback()
             End If
         Catch ex As Exception
-            t.Rollback()
+            If Not t Is Nothing Then t.Rollback()
             ErrHandle(ex, "DeleteToKhai", "")
         End Try
         Return kq

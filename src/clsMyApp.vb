@@ -158,6 +158,7 @@ Partial Public Class clsMyApp
         ' So ket noi, thuc hien ket noi, thu gui cau lenh kiem tra, neu loi, xu ly loi
         '======================================
         Try
+            If Not glbConn Is Nothing Then glbConn.Close()
             glbConn = Nothing
             If Not isAccess Then
                 ' dung connection ở class  
@@ -210,6 +211,7 @@ Partial Public Class clsMyApp
         ' So ket noi, thuc hien ket noi, thu gui cau lenh kiem tra, neu loi, xu ly loi
         '======================================
         Try
+            If Not glbConnK3 Is Nothing Then glbConnK3.Close()
             glbConnK3 = Nothing
 
 
@@ -231,7 +233,7 @@ Partial Public Class clsMyApp
             Return True
         Catch ex As Exception
             Try
-                glbIsConnnected = False
+                glbIsConnnectedK3 = False
                 ErrHandle(ex, "SQLOpenConn", "")
             Catch ex2 As Exception
             End Try
@@ -319,10 +321,11 @@ Partial Public Class clsMyApp
     Private Sub SQLAdapterRowUpdatedGetID(ByVal sender As Object, ByVal e As System.Data.OleDb.OleDbRowUpdatedEventArgs)
         Dim myCmd As OleDb.OleDbCommand
 
+        If e.StatementType <> StatementType.Insert Then Exit Sub
         myCmd = New OleDb.OleDbCommand("Select @@IDENTITY", CType(e.Command.Connection, OleDb.OleDbConnection))
         myCmd.Transaction = CType(e.Command.Transaction, OleDb.OleDbTransaction)
 
-        ' Runs once for each row the adapter writes. @@IDENTITY is read on the same connection and
+        ' Only inserted rows take the new ID. @@IDENTITY is read on the same connection and
         ' transaction as the row's command, so it returns the identity the Jet provider just
         ' generated. An OleDb command on a connection with a pending transaction must carry that
         ' transaction, or ExecuteScalar throws. AcceptChanges clears the Modified state that

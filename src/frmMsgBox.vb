@@ -56,22 +56,6 @@ Public Class frmMsgBox
             Me.lblMsg.Width = CInt(Me.lblMsg.Width - Me.lblMsg.Width / 2)
             Me.Width = CInt(Me.Width - Me.Width / 2)
             Me.Panel1.Width = CInt(Me.Panel1.Width - Me.Panel1.Width / 2)
-            If StyleMessage = 4 Then ' YesNo
-                ' do dai button khong du to... thi kh?c ph?c t?m th?i
-                If Me.Width < 220 Then
-                    Me.Width = 220
-                    Me.Panel1.Width = 220
-
-                End If
-            End If
-            ' These floors apply only to messages of 15 characters or fewer, so the 85 px buttons
-            ' still fit.
-            If StyleMessage = 3 Then ' (vbYesNoCancel) Then
-                If Me.Width < 320 Then
-                    Me.Width = 320
-                    Me.Panel1.Width = 320
-                End If
-            End If
         Else
             ' Every character past 15 adds 6 px. For example, a 40-character line halves the 300
             ' px label to 150, then adds 150.
@@ -80,6 +64,21 @@ Public Class frmMsgBox
             Me.lblMsg.Width = CInt(Me.lblMsg.Width - Me.lblMsg.Width / 2 + iWidth)
             Me.Width = CInt(Me.Width - Me.Width / 2 + iWidth)
             Me.Panel1.Width = CInt(Me.Panel1.Width - Me.Panel1.Width / 2 + iWidth)
+        End If
+        If StyleMessage = 4 Then ' YesNo
+            ' do dai button khong du to... thi kh?c ph?c t?m th?i
+            If Me.Width < 220 Then
+                Me.Width = 220
+                Me.Panel1.Width = 220
+
+            End If
+        End If
+        ' These floors apply to short and long messages alike, so the 85 px buttons still fit.
+        If StyleMessage = 3 Then ' (vbYesNoCancel) Then
+            If Me.Width < 320 Then
+                Me.Width = 320
+                Me.Panel1.Width = 320
+            End If
         End If
 
         If StyleMessage = 0 Then ' (vbOKOnly) Then

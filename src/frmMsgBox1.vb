@@ -37,21 +37,6 @@ Public Class frmMsgBox1
             Me.lblMsg.Width = lblMsg.Width - lblMsg.Width / 2
             Me.Width = Me.Width - Me.Width / 2
             Me.Panel1.Width = Me.Panel1.Width - Me.Panel1.Width / 2
-            If StyleMessage = MessageStyle.MsgQuestionSaveAs Then
-                ' Minimum widths so the two or three 85-pixel buttons still fit in the halved
-                ' panel.
-                If Me.Width < 220 Then
-                    Me.Width = 220
-                    Me.Panel1.Width = 220
-                End If
-            End If
-
-            If StyleMessage = MessageStyle.MsgQuestionYesNoCancel Then
-                If Me.Width < 320 Then
-                    Me.Width = 320
-                    Me.Panel1.Width = 320
-                End If
-            End If
         Else
             ' Each character past 15 adds 6 pixels. A 40-character line adds (40 - 15) * 6 = 150,
             ' so the label becomes 150 + 150 = 300.
@@ -59,6 +44,21 @@ Public Class frmMsgBox1
             Me.lblMsg.Width = lblMsg.Width - lblMsg.Width / 2 + Mes_width
             Me.Width = Me.Width - Me.Width / 2 + Mes_width
             Me.Panel1.Width = Me.Panel1.Width - Me.Panel1.Width / 2 + Mes_width
+        End If
+        If StyleMessage = MessageStyle.MsgQuestionSaveAs Then
+            ' Minimum widths so the two or three 85-pixel buttons still fit in the resized
+            ' panel.
+            If Me.Width < 220 Then
+                Me.Width = 220
+                Me.Panel1.Width = 220
+            End If
+        End If
+
+        If StyleMessage = MessageStyle.MsgQuestionYesNoCancel Then
+            If Me.Width < 320 Then
+                Me.Width = 320
+                Me.Panel1.Width = 320
+            End If
         End If
 
 

@@ -226,9 +226,10 @@ Public Class frmSendError
             xmlnodeLocal.InnerText = LogFile
             xmlEl.AppendChild(xmlnodeLocal)
 
-            xmlnodeLocal = xmlDom.CreateElement("logFileData", "dt:dt='bin.base64'")
+            xmlnodeLocal = xmlDom.CreateElement("logFileData")
             xmlEl.AppendChild(xmlnodeLocal)
             xmlElData = xmlnodeLocal
+            xmlElData.SetAttribute("dt", "urn:schemas-microsoft-com:datatypes", "bin.base64")
 
             xmlnodeLocal.InnerText = System.Convert.ToBase64String(ReadFileAsByteArray(myApp.AppStartupPath & "\" & LogFile))
 
@@ -236,10 +237,11 @@ Public Class frmSendError
             xmlnodeLocal.InnerText = "error.rar"
             xmlEl.AppendChild(xmlnodeLocal)
 
-            xmlnodeLocal = xmlDom.CreateElement("errorFileData ", "dt:dt='bin.base64'")
+            xmlnodeLocal = xmlDom.CreateElement("errorFileData")
 
             xmlEl.AppendChild(xmlnodeLocal)
             xmlElData = xmlnodeLocal
+            xmlElData.SetAttribute("dt", "urn:schemas-microsoft-com:datatypes", "bin.base64")
             xmlnodeLocal.InnerText = System.Convert.ToBase64String(ReadFileAsByteArray(myApp.AppStartupPath & "\" & "error.rar"))
             If FileIO.FileSystem.FileExists(myApp.AppStartupPath & "\Tempts\Error.HTML") Then
                 xmlnodeLocal = xmlDom.CreateElement("logFileServer")
@@ -249,7 +251,8 @@ Public Class frmSendError
                 xmlnodeLocal = xmlDom.CreateElement("logFileServerData")
                 xmlEl.AppendChild(xmlnodeLocal)
                 xmlElData = xmlnodeLocal
-                xmlnodeLocal.InnerText = System.Convert.ToBase64String(ReadBinData(myApp.AppStartupPath & "\" & "source.xml"))
+                xmlElData.SetAttribute("dt", "urn:schemas-microsoft-com:datatypes", "bin.base64")
+                xmlnodeLocal.InnerText = System.Convert.ToBase64String(ReadBinData(myApp.AppStartupPath & "\Tempts\Error.HTML"))
             End If
 
             ' The root is appended last so that it follows the declaration.
@@ -317,7 +320,7 @@ Public Class frmSendError
             ' fixed value, so error.rar is never read here.
             XMLBody = "<root xmlns:dt='urn:schemas-microsoft-com:datatypes'><app>" & myApp.APP_NAME & "</app><version>" & myApp.glbVersion & "</version>  <lastUpdate>" & ngayBD & "</lastUpdate><dateStartUse></dateStartUse><maDoanhNghiep>" & SecurityElement.Escape(MaDoanhNghiep) & "</maDoanhNghiep> <maHQ>" & _
                       SecurityElement.Escape(maHQ) & "</maHQ>" & "<tenHQ>" & SecurityElement.Escape(myApp.FontUnicode2TCVN(tenHQ)) & "</tenHQ>" & "<thongTinDoanhNghiep>" & _
-                      "SanPham:" & myApp.APP_NAME & "&lt;BR&gt;Version:" & myApp.glbVersion & "&lt;BR&gt;lastUpdate:" & ngayBD & "&lt;BR&gt;dateStartUse:" & myApp.glbVersion & "&lt;BR&gt;maHQ:" & SecurityElement.Escape(maHQ) & "&lt;BR&gt;tenHQ:" & SecurityElement.Escape(myApp.FontUnicode2TCVN(tenHQ)) & _
+                      "SanPham:" & myApp.APP_NAME & "&lt;BR&gt;Version:" & myApp.glbVersion & "&lt;BR&gt;lastUpdate:" & ngayBD & "&lt;BR&gt;dateStartUse:" & Version & "&lt;BR&gt;maHQ:" & SecurityElement.Escape(maHQ) & "&lt;BR&gt;tenHQ:" & SecurityElement.Escape(myApp.FontUnicode2TCVN(tenHQ)) & _
                       "&lt;BR&gt;MaDN:" & SecurityElement.Escape(MaDoanhNghiep) & "&lt;BR&gt;TenDN:" & SecurityElement.Escape(tenDN) & "&lt;BR&gt;DiaChi:" & SecurityElement.Escape(DiaChi) & "&lt;BR&gt;DienThoaiFax:" & SecurityElement.Escape(DienThoai) & "&lt;BR&gt;Email:" & SecurityElement.Escape(email) & _
                       "&lt;BR&gt;NguoiLH:" & SecurityElement.Escape(nguoiLH) & "&lt;BR&gt;DT_NLH:" & SecurityElement.Escape(DT_NLH) & "&lt;BR&gt;ProductionKey:" & SecurityElement.Escape(keyKH) & _
                       "&lt;BR&gt;<maDN>" & SecurityElement.Escape(MaDoanhNghiep) & "</maDN><tenDN>" & SecurityElement.Escape(tenDN) & "</tenDN><diaChi>" & SecurityElement.Escape(DiaChi) & "</diaChi><dienThoaiFax>" & SecurityElement.Escape(DienThoai) & "</dienThoaiFax><email>" & SecurityElement.Escape(email) & _

@@ -52,7 +52,7 @@ Public Class ConfigTests
     <Fact>
     Public Sub RegistryInConfigFileIgnoresCase()
         Dim app As clsMyApp = NewApp()
-        app.RegWriteRegistry(RegistryHive.CurrentUser, "SendError", "NguoiLienHe", "An")
+        Assert.True(app.RegWriteRegistry(RegistryHive.CurrentUser, "SendError", "NguoiLienHe", "An"))
         app.RegWriteRegistry(RegistryHive.CurrentUser, "SendError", "NguoiLienHe", "Bình")
         Assert.Equal("Bình", app.RegReadRegistry(RegistryHive.LocalMachine, "sendERROR", "nguoilienhe"))
         Assert.Equal("", app.RegReadRegistry(RegistryHive.CurrentUser, "SendError", "Khac"))

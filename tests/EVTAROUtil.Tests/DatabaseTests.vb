@@ -202,5 +202,11 @@ Public Class DatabaseTests
         Assert.Equal("C34", app.GetNewCodeVNACCS5("C34", "SMAHQ_MOI", "MA_CU", "MA_MOI"))
         Assert.Equal("C01A", app.GetNewCodeVNACCS5("C01A", "SMAHQ_MOI", "MA_CU", "MA_MOI"))
         Assert.Null(app.GetNewCodeVNACCS5(Nothing, "SMAHQ_MOI", "MA_CU", "MA_MOI"))
+        ' A failing lookup shows its errors and gives the old code back.
+        For i As Integer = 1 To 3
+            Dialogs.Click(Of frmErrHandle)("cmdDong")
+        Next
+        Assert.Equal("C34C", app.GetNewCodeVNACCS5("C34C", "KhongCo", "MA_CU", "MA_MOI"))
+        Dialogs.Done()
     End Sub
 End Class

@@ -18,9 +18,12 @@ Public Class DialogTests
         Assert.Equal(6L, app.MsgBox("Xóa?", 4, 0))
         Dialogs.Expect(Of frmMsgBox)(Sub(f) f.AcceptButton.PerformClick())
         Assert.Equal(2L, app.MsgBox("Lưu trước khi đóng?", 3, 512))
-        ' Esc presses the Cancel button.
-        Dialogs.Expect(Of frmMsgBox)(Sub(f) f.CancelButton.PerformClick())
-        Assert.Equal(7L, app.MsgBox("Xóa?", 4))
+        ' Esc presses the Cancel button. A line a little over 15 characters still shows both buttons.
+        Dialogs.Expect(Of frmMsgBox)(Sub(f)
+                                         Dialogs.AssertButtonsShowInFull(f)
+                                         f.CancelButton.PerformClick()
+                                     End Sub)
+        Assert.Equal(7L, app.MsgBox("Xóa tờ khai này?", 4))
         Dialogs.Click(Of frmMsgBox)("cmdNo")
         Assert.Equal(7L, app.MsgBox("Lưu trước khi đóng?", 3))
         Dialogs.Done()
@@ -31,6 +34,7 @@ Public Class DialogTests
         Dim app As New clsMyApp
         Dialogs.Expect(Of frmMsgBox1)(Sub(f)
                                           Assert.True(Dialogs.Find(f, "cmdCancel").Visible)
+                                          Assert.True(Dialogs.Find(f, "cmdYes").Left >= 0)
                                           f.AcceptButton.PerformClick()
                                       End Sub)
         Assert.Equal(7L, app.MsgBox1("Lưu trước khi đóng?", MessageStyle.MsgQuestionYesNoCancel, MessageDefaultCommand.vbMsgDefaultButton2))
@@ -38,7 +42,7 @@ Public Class DialogTests
                                           Dialogs.AssertButtonsShowInFull(f)
                                           Dialogs.Press(f, "cmdYes")
                                       End Sub)
-        Assert.Equal(6L, app.MsgBox1("Xóa?", MessageStyle.MsgQuestionSaveAs))
+        Assert.Equal(6L, app.MsgBox1("Xóa tờ khai này?", MessageStyle.MsgQuestionSaveAs))
         Dialogs.Expect(Of frmMsgBox1)(Sub(f) f.AcceptButton.PerformClick())
         Assert.Equal(1L, app.MsgBox1("Xong", MessageStyle.MsgInformation))
         Dialogs.Done()

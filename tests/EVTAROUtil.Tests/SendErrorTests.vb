@@ -67,6 +67,40 @@ Public Class SendErrorTests
     End Sub
 
     <Fact>
+    Public Sub ReportBuiltThroughTheDomCarriesItsFilesAsBase64()
+        Dim before As Integer = ReportFiles().Length
+        Dim archive As Byte() = {82, 97, 114, 33, 26, 7, 0}
+        File.WriteAllBytes(Path.Combine(StartupFolder, "error.rar"), archive)
+        Dim tempts As String = Path.Combine(StartupFolder, "Tempts")
+        Directory.CreateDirectory(tempts)
+        File.WriteAllText(Path.Combine(tempts, "Error.HTML"), "<html>Lỗi máy chủ</html>")
+        File.AppendAllText(Path.Combine(StartupFolder, "EcusErr.log"), "dòng nhật ký")
+        Dim said = Dialogs.ReadThenClick(Of frmMsgBox)("cmdOK")
+        Try
+            Dim f As New frmSendError
+            Fill(f, "An", "0901234567", "Lỗi")
+            f.sendError1()
+        Finally
+            File.Delete(Path.Combine(StartupFolder, "error.rar"))
+            Directory.Delete(tempts, True)
+        End Try
+        Dialogs.Done()
+        Assert.Equal("Đã gửi xong, cám ơn bạn đã gửi thông tin lỗi đến nhà cung cấp ", said.Value)
+        Assert.Equal(before + 1, ReportFiles().Length)
+        Dim doc As New XmlDocument
+        doc.Load(ReportFiles().OrderBy(Function(x) x).Last())
+        Dim data As New Dictionary(Of String, Byte())
+        For Each name As String In {"logFileData", "errorFileData", "logFileServerData"}
+            Dim el As XmlElement = CType(doc.SelectSingleNode("root/" & name), XmlElement)
+            Assert.Equal("bin.base64", el.GetAttribute("dt", "urn:schemas-microsoft-com:datatypes"))
+            data(name) = Convert.FromBase64String(el.InnerText)
+        Next
+        Assert.Contains("dòng nhật ký", Text.Encoding.UTF8.GetString(data("logFileData")))
+        Assert.Equal(archive, data("errorFileData"))
+        Assert.Equal("<html>Lỗi máy chủ</html>", Text.Encoding.UTF8.GetString(data("logFileServerData")))
+    End Sub
+
+    <Fact>
     Public Sub MissingContactIsAskedFor()
         Dim app As clsMyApp = NewApp()
         Dim before As Integer = ReportFiles().Length
