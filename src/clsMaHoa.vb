@@ -184,7 +184,6 @@ Public Class clsMaHoa
             ch.ChainPolicy.UrlRetrievalTimeout = New TimeSpan(0, 0, 30)
             ch.ChainPolicy.VerificationFlags = X509VerificationFlags.AllowUnknownCertificateAuthority
             Dim valid As Boolean = ch.Build(cert)
-            Dim x As X509ChainElementCollection = ch.ChainElements
             Return valid
         Catch ex As Exception
             Throw ex

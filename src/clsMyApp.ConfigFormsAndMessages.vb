@@ -117,7 +117,7 @@ Partial Public Class clsMyApp
                 If IsNumeric(Value) Then
                     mdData = Value
                 Else
-                    mdData = CType(0, String)
+                    mdData = "0"
                 End If
 
             Case Else

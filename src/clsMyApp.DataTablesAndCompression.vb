@@ -1,6 +1,5 @@
 Imports System.Data.Common
 Imports System.Runtime.InteropServices
-Imports EVTARO.Util.ObveDexDB
 Imports System.Data
 Imports System.Data.Odbc
 Imports System.Drawing
@@ -10,7 +9,6 @@ Imports System.Windows.Forms
 Imports System.Text
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
-Imports EVTARO.Util.SCHEMA
 Imports System.IO.Compression
 Imports System.Security.Cryptography
 
@@ -197,7 +195,6 @@ Partial Public Class clsMyApp
         ' The write left ms at its end; without rewinding, Read would copy nothing.
         ms.Position = 0
 
-        Dim ms1 As New MemoryStream
         Dim compressed As Byte() = New Byte(ms.Length - 1) {}
         ms.Read(compressed, 0, compressed.Length)
 
@@ -421,7 +418,6 @@ Partial Public Class clsMyApp
     End Sub
 
     Public Function SQLOpenDataTable_DTOKHAIMD(ByVal Key_DtokhaiMDID As Long) As DataTable
-        Dim dsMap As New DataSet()
         Dim strSQL_DTOKHAIMD As String
         Try
             ' Key_DtokhaiMDID is a Long, so only digits and a minus sign can enter the SQL text.
@@ -436,7 +432,6 @@ Partial Public Class clsMyApp
         End Try
     End Function
     Public Function SQLOpenDataTable_DTOKHAIMD_VNACCS(ByVal Key_DtokhaiMDID As Long) As DataTable
-        Dim dsMap As New DataSet()
         Dim strSQL_DTOKHAIMD As String
         Try
             strSQL_DTOKHAIMD = "Select * From DTOKHAIMD_VNACCS Where [_DTokhaiMDID]= " & Key_DtokhaiMDID
@@ -451,7 +446,6 @@ Partial Public Class clsMyApp
     End Function
     'VNACCS
     Public Function SQLOpenDataTable_DTOKHAIMD_VNACCS2(ByVal Key_DtokhaiMDID As Long) As DataTable
-        Dim dsMap As New DataSet()
         Dim strSQL_DTOKHAIMD As String
         Try
             strSQL_DTOKHAIMD = "Select * From DTOKHAIMD_VNACCS2 Where [_DTokhaiMDID]= " & Key_DtokhaiMDID
@@ -466,7 +460,6 @@ Partial Public Class clsMyApp
     End Function
 
     Public Function SQLOpenDataTable_DHANGMDDK(ByVal Key_DtokhaiMDID As Long) As DataTable
-        Dim dsMap As New DataSet()
         Try
             ' Goods lines come back ordered by STTHANG.
             Return Me.SQLOpenDataTable("SELECT * FROM DHANGMDDK WHERE [_DtokhaiMDID]=" & Key_DtokhaiMDID & " Order By STTHANG", "DHANGMDDK")

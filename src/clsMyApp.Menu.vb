@@ -8,7 +8,6 @@ Imports System.Windows.Forms
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports System.Security.Cryptography
-Imports Compress.GzipStream
 
 
 Partial Public Class clsMyApp

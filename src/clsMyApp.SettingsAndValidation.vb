@@ -344,8 +344,6 @@ Partial Public Class clsMyApp
                 Return True
             Else
                 Dim index As Integer
-                Dim valueTarget As New System.Text.StringBuilder(Data.Length)
-
                 For i As Integer = 0 To Data.Length - 1
                     index = re.IndexOf(Data.Chars(i))
                     If index < 0 Then
@@ -375,8 +373,6 @@ Partial Public Class clsMyApp
                 Return ""
             End If
             Dim index As Integer
-            Dim valueTarget As New System.Text.StringBuilder(Data.Length)
-
             For i As Integer = 0 To Data.Length - 1
                 index = re.IndexOf(Data.Chars(i))
                 If index < 0 Then
@@ -416,8 +412,6 @@ Partial Public Class clsMyApp
                 Return True
             Else
                 Dim index As Integer
-                Dim valueTarget As New System.Text.StringBuilder(Data.Length)
-
                 For i As Integer = 0 To Data.Length - 1
                     index = re.IndexOf(Data.Chars(i))
                     If index < 0 Then
@@ -446,8 +440,6 @@ Partial Public Class clsMyApp
                 Return ""
             End If
             Dim index As Integer
-            Dim valueTarget As New System.Text.StringBuilder(Data.Length)
-
             For i As Integer = 0 To Data.Length - 1
                 index = re.IndexOf(Data.Chars(i))
                 If index < 0 Then

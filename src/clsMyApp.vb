@@ -322,8 +322,8 @@ Partial Public Class clsMyApp
         Dim myCmd As OleDb.OleDbCommand
 
         If e.StatementType <> StatementType.Insert Then Exit Sub
-        myCmd = New OleDb.OleDbCommand("Select @@IDENTITY", CType(e.Command.Connection, OleDb.OleDbConnection))
-        myCmd.Transaction = CType(e.Command.Transaction, OleDb.OleDbTransaction)
+        myCmd = New OleDb.OleDbCommand("Select @@IDENTITY", e.Command.Connection)
+        myCmd.Transaction = e.Command.Transaction
 
         ' Only inserted rows take the new ID. @@IDENTITY is read on the same connection and
         ' transaction as the row's command, so it returns the identity the Jet provider just

@@ -46,8 +46,8 @@ Public Class frmMsgBox
         ' kiem tra do dai phan tu lon nhat
         MaxLen = 0
         For i = 0 To strarr.Length - 1
-            If MaxLen < strarr(CInt(i)).Length Then
-                MaxLen = strarr(CInt(i)).Length
+            If MaxLen < strarr(i).Length Then
+                MaxLen = strarr(i).Length
             End If
         Next i
 
@@ -94,7 +94,7 @@ Public Class frmMsgBox
             ' Centres two 85 px buttons with a 7 px gap. For example, a 220 px panel puts Yes at
             ' 25 and No at 117.
             Me.cmdYes.Left = CInt((Me.Panel1.Width - cmdYes.Width * 2) / 2)
-            Me.cmdNo.Left = CInt(cmdYes.Left + cmdYes.Width + 7)
+            Me.cmdNo.Left = cmdYes.Left + cmdYes.Width + 7
             Me.CancelButton = Me.cmdNo
         ElseIf StyleMessage = 3 Then ' (vbYesNoCancel) Then
             Me.Pic_Question.Visible = True
@@ -102,8 +102,8 @@ Public Class frmMsgBox
             Me.cmdNo.Visible = True
             Me.cmdCancel.Visible = True
             Me.cmdYes.Left = CInt((Me.Panel1.Width - cmdYes.Width * 3) / 2)
-            Me.cmdNo.Left = CInt(cmdYes.Left + cmdYes.Width + 7)
-            Me.cmdCancel.Left = CInt(cmdNo.Left + cmdNo.Width + 7)
+            Me.cmdNo.Left = cmdYes.Left + cmdYes.Width + 7
+            Me.cmdCancel.Left = cmdNo.Left + cmdNo.Width + 7
             Me.CancelButton = Me.cmdCancel
         End If
 

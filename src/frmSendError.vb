@@ -362,12 +362,10 @@ Public Class frmSendError
     Function SendMessage(ByVal oDom As XmlDocument) As String
         Dim objX As Object
         Dim strReplyX As String
-        Dim XMLBody As XmlDocument
         Dim i As Integer
 
         objX = CreateObject("Msxml2.XMLHTTP")
 
-        XMLBody = New XmlDocument
         'Call the POST method
         Try
             objX.Open("POST", cmsSOAPListener, False)
