@@ -226,8 +226,8 @@ Partial Public Class clsMyApp
         'Kiem tra Key Hive 
         Reg = Registry.ClassesRoot
         Result = ""
-        Dim Byte1() As Byte = Nothing 'Chi cac gia tri gia nguyen ve kieu Byte() , chuoi mac dinh rong
-        Dim StrChi As String = ""
+        Dim valueBytes() As Byte = Nothing 'Chi cac gia tri gia nguyen ve kieu Byte() , chuoi mac dinh rong
+        Dim hexText As String = ""
         Try
             'Chon Hive
             Select Case Hive
@@ -245,15 +245,15 @@ Partial Public Class clsMyApp
 
             'Doc Value cua key
             If Not RegKey Is Nothing Then
-                ' A missing key or value leaves Byte1 as Nothing, and a non-binary value fails the
-                ' cast; either way the Catch returns "".
-                Byte1 = CType(RegKey.GetValue(ValueName), Byte())  'Ép kiểu Byte()
+                ' A missing key or value leaves valueBytes as Nothing, and a non-binary value fails
+                ' the cast; either way the Catch returns "".
+                valueBytes = CType(RegKey.GetValue(ValueName), Byte())  'Ép kiểu Byte()
                 RegKey.Close()
             End If
-            For I As Int64 = 0 To Byte1.Length - 1
-                StrChi += String.Format("{0:X2} ", Byte1(I)) '{0:X2} chuyen so Hex
+            For I As Int64 = 0 To valueBytes.Length - 1
+                hexText += String.Format("{0:X2} ", valueBytes(I)) '{0:X2} chuyen so Hex
             Next
-            Return StrChi
+            Return hexText
         Catch ex As Exception
             Try
             Catch

@@ -71,9 +71,9 @@ Partial Public Class clsMyApp
         Try
             ' The name is the process name without the ".exe" extension. If one Kill throws, the
             ' remaining processes are left running.
-            Dim pStart() As Process = Process.GetProcessesByName(name)
+            Dim processes() As Process = Process.GetProcessesByName(name)
             Dim pro As Process
-            For Each pro In pStart
+            For Each pro In processes
                 pro.Kill()
             Next
         Catch ex As Exception

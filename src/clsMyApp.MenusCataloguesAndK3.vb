@@ -21,11 +21,11 @@ Partial Public Class clsMyApp
     ''' </summary>
     Private Function CheckMenu(ByVal menuName As String) As Long
         Try
-            Dim recordCount As Long
+            Dim menuID As Long
             strSQL = "Select MenuID From SYSAPPMENU Where MenuCode = '" & Replace(UCase(menuName), "'", "''") & "'"
-            recordCount = SQLExecuteScalar(strSQL, False, "")
-            If recordCount <> 0 Then
-                Return recordCount
+            menuID = SQLExecuteScalar(strSQL, False, "")
+            If menuID <> 0 Then
+                Return menuID
             Else
                 Return 0
             End If
@@ -52,11 +52,11 @@ Partial Public Class clsMyApp
 
     Private Function GetMenuID(ByVal menuName As String) As Long
         Try
-            Dim recordCount As Long
+            Dim menuID As Long
             strSQL = "Select MenuID From SYSAPPMENU Where MenuCode = '" & Replace(UCase(menuName), "'", "''") & "'"
-            recordCount = SQLExecuteScalar(strSQL, False, "")
-            If recordCount <> 0 Then
-                Return recordCount
+            menuID = SQLExecuteScalar(strSQL, False, "")
+            If menuID <> 0 Then
+                Return menuID
             Else
                 Return 0
             End If

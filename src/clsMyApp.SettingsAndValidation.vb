@@ -90,15 +90,15 @@ Partial Public Class clsMyApp
     End Sub
     Public Function GetSYSPARA_Number(ByVal strCode As String) As Double
         Dim dsSysPara As DataSet
-        Dim str As Double
+        Dim number As Double
         dsSysPara = SQLOpenDataSet("SELECT * FROM  SYSPARA WHERE Code='" & Replace(strCode, "'", "''") & "' ", "SYSPARA", False, "")
         ' A missing code reads as 0.
         If dsSysPara.Tables(0).Rows.Count = 0 Then
             Return 0
         End If
-        str = dsSysPara.Tables(0).Rows(0)("ECUSNumber")
+        number = dsSysPara.Tables(0).Rows(0)("ECUSNumber")
         dsSysPara = Nothing
-        Return str
+        Return number
     End Function
     Public Sub SetSYSPARA_Number(ByVal strCode As String, ByVal stringValue As String)
         Dim dsSysPara As DataSet
@@ -520,10 +520,10 @@ Partial Public Class clsMyApp
     End Function
     Function checkDecimalNumber() As Boolean
         Try
-            Dim yourrname As String = RegReadRegistryK3(RegistryHive.CurrentUser, "Control Panel\International", "sDecimal")
+            Dim decimalSeparator As String = RegReadRegistryK3(RegistryHive.CurrentUser, "Control Panel\International", "sDecimal")
             ' True only when the current user's decimal separator is exactly ".". Any error gives
             ' False.
-            If yourrname <> "." Then
+            If decimalSeparator <> "." Then
                 Return False
             Else
                 Return True
