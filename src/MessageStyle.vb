@@ -1,5 +1,5 @@
 ''' <summary>
-''' Button sets of frmMsgBox1, with the numbers frmMsgBox uses: 0 OK, 4 Yes/No, 3 Yes/No/Cancel.
+''' Button sets of frmMsgBox and frmMsgBox1: 0 OK, 4 Yes/No, 3 Yes/No/Cancel.
 ''' </summary>
 Public Enum MessageStyle
     MsgInformation = 0
@@ -8,7 +8,7 @@ Public Enum MessageStyle
 End Enum
 
 ''' <summary>
-''' Default button of frmMsgBox1: first, second or third.
+''' Default button of frmMsgBox and frmMsgBox1: first, second or third.
 ''' </summary>
 Public Enum MessageDefaultCommand
     vbMsgDefaultButton1 = 0

@@ -65,7 +65,7 @@ Public Class frmMsgBox
             Me.Width = CInt(Me.Width - Me.Width / 2 + iWidth)
             Me.Panel1.Width = CInt(Me.Panel1.Width - Me.Panel1.Width / 2 + iWidth)
         End If
-        If StyleMessage = 4 Then ' YesNo
+        If StyleMessage = MessageStyle.MsgQuestionSaveAs Then
             ' do dai button khong du to... thi kh?c ph?c t?m th?i
             If Me.Width < 220 Then
                 Me.Width = 220
@@ -74,20 +74,20 @@ Public Class frmMsgBox
             End If
         End If
         ' These floors apply to short and long messages alike, so the 85 px buttons still fit.
-        If StyleMessage = 3 Then ' (vbYesNoCancel) Then
+        If StyleMessage = MessageStyle.MsgQuestionYesNoCancel Then
             If Me.Width < 320 Then
                 Me.Width = 320
                 Me.Panel1.Width = 320
             End If
         End If
 
-        If StyleMessage = 0 Then ' (vbOKOnly) Then
+        If StyleMessage = MessageStyle.MsgInformation Then
             Me.Pic_info.Visible = True
             Me.cmdOK.Visible = True
             Me.cmdOK.Left = CInt((Me.Panel1.Width - cmdOK.Width) / 2)
             ' Esc clicks the CancelButton, so it returns that button's code.
             Me.CancelButton = Me.cmdOK
-        ElseIf StyleMessage = 4 Then ' (vbYesNo) Then
+        ElseIf StyleMessage = MessageStyle.MsgQuestionSaveAs Then
             Me.Pic_Question.Visible = True
             Me.cmdYes.Visible = True
             Me.cmdNo.Visible = True
@@ -96,7 +96,7 @@ Public Class frmMsgBox
             Me.cmdYes.Left = CInt((Me.Panel1.Width - cmdYes.Width * 2) / 2)
             Me.cmdNo.Left = cmdYes.Left + cmdYes.Width + 7
             Me.CancelButton = Me.cmdNo
-        ElseIf StyleMessage = 3 Then ' (vbYesNoCancel) Then
+        ElseIf StyleMessage = MessageStyle.MsgQuestionYesNoCancel Then
             Me.Pic_Question.Visible = True
             Me.cmdYes.Visible = True
             Me.cmdNo.Visible = True
@@ -116,48 +116,48 @@ Public Class frmMsgBox
     End Sub
 
     Private Sub cmdYes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdYes.Click
-        ResultMessage = 6
+        ResultMessage = MsgBoxResult.Yes
         Me.Close()
     End Sub
 
     Private Sub cmdNo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdNo.Click
-        Me.ResultMessage = 7
+        Me.ResultMessage = MsgBoxResult.No
         Me.Close()
     End Sub
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
-        ResultMessage = 2
+        ResultMessage = MsgBoxResult.Cancel
         Me.Close()
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        Me.ResultMessage = 1
+        Me.ResultMessage = MsgBoxResult.OK
         Me.Close()
     End Sub
 
     Private Sub SetDefaultCommand()
-        If StyleMessage = 0 Then
+        If StyleMessage = MessageStyle.MsgInformation Then
             AcceptButton = cmdOK
             cmdOK.Focus()
-        ElseIf StyleMessage = 4 Then
-            If DefaultCommand = 0 Then
+        ElseIf StyleMessage = MessageStyle.MsgQuestionSaveAs Then
+            If DefaultCommand = MessageDefaultCommand.vbMsgDefaultButton1 Then
                 AcceptButton = cmdYes
                 cmdYes.Focus()
-            ElseIf DefaultCommand = 256 Then
+            ElseIf DefaultCommand = MessageDefaultCommand.vbMsgDefaultButton2 Then
                 AcceptButton = cmdNo
                 cmdNo.Focus()
             Else
                 AcceptButton = cmdYes
                 cmdYes.Focus()
             End If
-        ElseIf StyleMessage = 3 Then
-            If DefaultCommand = 0 Then
+        ElseIf StyleMessage = MessageStyle.MsgQuestionYesNoCancel Then
+            If DefaultCommand = MessageDefaultCommand.vbMsgDefaultButton1 Then
                 AcceptButton = cmdYes
                 cmdYes.Focus()
-            ElseIf DefaultCommand = 256 Then
+            ElseIf DefaultCommand = MessageDefaultCommand.vbMsgDefaultButton2 Then
                 AcceptButton = cmdNo
                 cmdNo.Focus()
-            ElseIf DefaultCommand = 512 Then
+            ElseIf DefaultCommand = MessageDefaultCommand.vbMsgDefaultButton3 Then
                 AcceptButton = cmdCancel
                 cmdCancel.Focus()
             Else

@@ -96,20 +96,19 @@ Public Class frmMsgBox1
 
     End Sub
     Private Sub cmdYes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdYes.Click
-        ' Codes 6, 7, 2 and 1 match the VB MsgBoxResult values for Yes, No, Cancel and OK.
-        ResultMessage = 6
+        ResultMessage = MsgBoxResult.Yes
         Me.Close()
     End Sub
     Private Sub cmdNo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNo.Click
-        ResultMessage = 7
+        ResultMessage = MsgBoxResult.No
         Me.Close()
     End Sub
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
-        ResultMessage = 2
+        ResultMessage = MsgBoxResult.Cancel
         Me.Close()
     End Sub
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        ResultMessage = 1
+        ResultMessage = MsgBoxResult.OK
         Me.Close()
     End Sub
     ''' <summary>

@@ -63,7 +63,7 @@ Public Class frmSendError
             ' which throws.
             Me.ProgressBar1.Value = 10
 
-            For i As Integer = 1 To 10 - 5
+            For i As Integer = 1 To 5
                 ' This sleep blocks the UI thread for about 1 second in total, so Refresh is
                 ' needed for the bar to repaint.
                 Threading.Thread.Sleep(200)
