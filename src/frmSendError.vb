@@ -85,9 +85,9 @@ Public Class frmSendError
     ''' characters instead of SecurityElement.Escape.
     ''' </summary>
     Public Sub sendError1()
-        Dim XMLBody As String, ngayBD As String
+        Dim XMLBody As String, lastUpdate As String
         Dim maHQ, tenHQ, MaDoanhNghiep, DiaChi, DienThoai, email, DT_NLH, nguoiLH, keyKH, tenDN As String
-        Dim dnTTDN As String, Version As String
+        Dim dnTTDN As String, dateStartUse As String
         Try
             Dim xmlDom2 As New XmlDocument
             ' The config file must exist before Load, or Load throws.
@@ -108,15 +108,15 @@ Public Class frmSendError
 
 
             xmlDom2.Save(myApp.AppStartupPath & "\" & myApp.CONFIG_FILE)
-            ngayBD = myApp.lastUpdate
-            Version = ""
+            lastUpdate = myApp.lastUpdate
+            dateStartUse = ""
             dnTTDN = ""
             ' Each line is joined with a literal <BR>. As InnerText it is escaped, so the service
             ' gets it as text, not elements.
             dnTTDN &= "SanPham:" & myApp.APP_NAME & "<BR>" & ControlChars.CrLf
             dnTTDN &= "Version:" & myApp.glbVersion & "<BR>" & ControlChars.CrLf
-            dnTTDN &= "lastUpdate:" & ngayBD & "<BR>" & ControlChars.CrLf
-            dnTTDN &= "dateStartUse:" & Version & "<BR>" & ControlChars.CrLf
+            dnTTDN &= "lastUpdate:" & lastUpdate & "<BR>" & ControlChars.CrLf
+            dnTTDN &= "dateStartUse:" & dateStartUse & "<BR>" & ControlChars.CrLf
             dnTTDN &= "maHQ:" & maHQ & "<BR>" & ControlChars.CrLf
             dnTTDN &= "tenHQ:" & tenHQ & "<BR>" & ControlChars.CrLf
             dnTTDN &= "MaDN:" & MaDoanhNghiep & "<BR>" & ControlChars.CrLf
@@ -154,10 +154,10 @@ Public Class frmSendError
             xmlEl.AppendChild(xmlnodeLocal)
 
             xmlnodeLocal = xmlDom.CreateElement("lastUpdate")
-            xmlnodeLocal.InnerText = ngayBD
+            xmlnodeLocal.InnerText = lastUpdate
             xmlEl.AppendChild(xmlnodeLocal)
             xmlnodeLocal = xmlDom.CreateElement("dateStartUse")
-            xmlnodeLocal.InnerText = Version
+            xmlnodeLocal.InnerText = dateStartUse
             xmlEl.AppendChild(xmlnodeLocal)
 
             xmlnodeLocal = xmlDom.CreateElement("maDoanhNghiep")
@@ -284,9 +284,9 @@ Public Class frmSendError
     ''' contain no markup characters or LoadXml fails.
     ''' </summary>
     Public Sub sendError()
-        Dim XMLBody As String, ngayBD As String
+        Dim XMLBody As String, lastUpdate As String
         Dim maHQ, tenHQ, MaDoanhNghiep, DiaChi, DienThoai, email, DT_NLH, nguoiLH, keyKH, tenDN As String
-        Dim Version As String
+        Dim dateStartUse As String
         Try
             myMouseBusy(Me)
             Dim xmlDom2 As New XmlDocument
@@ -307,8 +307,8 @@ Public Class frmSendError
 
 
             xmlDom2.Save(myApp.AppStartupPath & "\" & myApp.CONFIG_FILE)
-            ngayBD = myApp.lastUpdate
-            Version = ""
+            lastUpdate = myApp.lastUpdate
+            dateStartUse = ""
 
             Dim strResult As String
 
@@ -318,9 +318,9 @@ Public Class frmSendError
             ' <BR> and <B> are written as &lt;...&gt; so they stay text, the same result InnerText
             ' gives in sendError1. Only tenHQ passes through FontUnicode2TCVN. errorFileData is a
             ' fixed value, so error.rar is never read here.
-            XMLBody = "<root xmlns:dt='urn:schemas-microsoft-com:datatypes'><app>" & myApp.APP_NAME & "</app><version>" & myApp.glbVersion & "</version>  <lastUpdate>" & ngayBD & "</lastUpdate><dateStartUse></dateStartUse><maDoanhNghiep>" & SecurityElement.Escape(MaDoanhNghiep) & "</maDoanhNghiep> <maHQ>" & _
+            XMLBody = "<root xmlns:dt='urn:schemas-microsoft-com:datatypes'><app>" & myApp.APP_NAME & "</app><version>" & myApp.glbVersion & "</version>  <lastUpdate>" & lastUpdate & "</lastUpdate><dateStartUse></dateStartUse><maDoanhNghiep>" & SecurityElement.Escape(MaDoanhNghiep) & "</maDoanhNghiep> <maHQ>" & _
                       SecurityElement.Escape(maHQ) & "</maHQ>" & "<tenHQ>" & SecurityElement.Escape(myApp.FontUnicode2TCVN(tenHQ)) & "</tenHQ>" & "<thongTinDoanhNghiep>" & _
-                      "SanPham:" & myApp.APP_NAME & "&lt;BR&gt;Version:" & myApp.glbVersion & "&lt;BR&gt;lastUpdate:" & ngayBD & "&lt;BR&gt;dateStartUse:" & Version & "&lt;BR&gt;maHQ:" & SecurityElement.Escape(maHQ) & "&lt;BR&gt;tenHQ:" & SecurityElement.Escape(myApp.FontUnicode2TCVN(tenHQ)) & _
+                      "SanPham:" & myApp.APP_NAME & "&lt;BR&gt;Version:" & myApp.glbVersion & "&lt;BR&gt;lastUpdate:" & lastUpdate & "&lt;BR&gt;dateStartUse:" & dateStartUse & "&lt;BR&gt;maHQ:" & SecurityElement.Escape(maHQ) & "&lt;BR&gt;tenHQ:" & SecurityElement.Escape(myApp.FontUnicode2TCVN(tenHQ)) & _
                       "&lt;BR&gt;MaDN:" & SecurityElement.Escape(MaDoanhNghiep) & "&lt;BR&gt;TenDN:" & SecurityElement.Escape(tenDN) & "&lt;BR&gt;DiaChi:" & SecurityElement.Escape(DiaChi) & "&lt;BR&gt;DienThoaiFax:" & SecurityElement.Escape(DienThoai) & "&lt;BR&gt;Email:" & SecurityElement.Escape(email) & _
                       "&lt;BR&gt;NguoiLH:" & SecurityElement.Escape(nguoiLH) & "&lt;BR&gt;DT_NLH:" & SecurityElement.Escape(DT_NLH) & "&lt;BR&gt;ProductionKey:" & SecurityElement.Escape(keyKH) & _
                       "&lt;BR&gt;<maDN>" & SecurityElement.Escape(MaDoanhNghiep) & "</maDN><tenDN>" & SecurityElement.Escape(tenDN) & "</tenDN><diaChi>" & SecurityElement.Escape(DiaChi) & "</diaChi><dienThoaiFax>" & SecurityElement.Escape(DienThoai) & "</dienThoaiFax><email>" & SecurityElement.Escape(email) & _
